@@ -271,7 +271,8 @@ Public Class Form1
                 For i As Integer = 1 To label1.Tag
                     aPlus.Add(i)
                 Next
-
+                iMin = 0
+                imax = label1.Tag
                 SplitPLUs(label1.Tag / 2)
             Else
                 Select Case oPrinter
@@ -373,7 +374,8 @@ Public Class Form1
                         For i As Integer = 1 To label1.Tag
                             aPlus.Add(i)
                         Next
-
+                        iMin = 0
+                        imax = label1.Tag
                         SplitPLUs(label1.Tag / 2)
                     Else
                         xP = New HillFiscal1.HillFiscal1(eFiscalRegisterType.eFP600, "", ComboBox1.Text, cmbBR.Text)
