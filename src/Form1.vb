@@ -124,8 +124,8 @@ Public Class Form1
 
         label1.Text = ""
 
-        ' The worker thread writes Label2 and reads the combo boxes and label1. This turns off the
-        ' cross-thread check that would otherwise throw.
+        ' The worker thread reads the combo boxes and label1, and writes Label2 through Invoke. This
+        ' turns off the cross-thread check that would otherwise throw on those reads.
         Control.CheckForIllegalCrossThreadCalls = False
 
     End Sub
@@ -218,8 +218,10 @@ Public Class Form1
             Work()
         Else
 
-            Label2.Text = "bad location - searching " + CStr(iPlu) + " range " + CStr(iMin) + "-" + CStr(imax)
-            label2.Refresh()
+            Label2.Invoke(Sub()
+                              Label2.Text = "bad location - searching " + CStr(iPlu) + " range " + CStr(iMin) + "-" + CStr(imax)
+                              label2.Refresh()
+                          End Sub)
             Dim res = xP.UserCommandFP600_PortOpened("107;F" + CStr(iPlu))
 
             ' "F", "0,0" and good entries all move the upper bound down. Only a corrupted entry
@@ -279,12 +281,16 @@ Public Class Form1
                     Case "DP"
                         ' DP puts the entry number in field 0 behind a "P" prefix. The other
                         ' models put it in field 1.
-                        Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
-                        label2.Refresh()
+                        Label2.Invoke(Sub()
+                                          Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
+                                          label2.Refresh()
+                                      End Sub)
                         DeletePLU(res.Item(1).sResponse.Split(","c)(0).Replace("P", ""))
                     Case Else
-                        Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
-                        label2.Refresh()
+                        Label2.Invoke(Sub()
+                                          Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
+                                          label2.Refresh()
+                                      End Sub)
                         DeletePLU(res.Item(1).sResponse.Split(","c)(1))
                 End Select
 

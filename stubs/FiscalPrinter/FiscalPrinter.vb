@@ -2,7 +2,7 @@
 ' and answers each with one line ended by CR on standard output, from the articles file named on
 ' the command line. Its first line is the location count (81000 FP600, 65023 FP550, 10000 DP),
 ' with ",open" after it while a receipt is open; each further line is <location>:<record>.
-' Deletions last while it runs. Each answer comes after a short pause, as a printer's does.
+' Deletions last while it runs.
 Module FiscalPrinter
 
     Dim articles As New SortedDictionary(Of Integer, String)
@@ -23,7 +23,6 @@ Module FiscalPrinter
         Dim c = Console.In.Read()
         While c <> -1
             If c = 13 Then
-                Threading.Thread.Sleep(3)
                 Console.Out.Write(Answer(command.ToString) + vbCr)
                 Console.Out.Flush()
                 command.Clear()
