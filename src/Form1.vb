@@ -256,54 +256,55 @@ Public Class Form1
     End Function
 
     ''' <summary>
-    ''' Deletes entries one by one, recursing after each delete. A response not starting with "P"
+    ''' Deletes entries one by one in a loop. A response not starting with "P"
     ''' ends the run by requesting cancellation.
     ''' </summary>
     Public Sub NextPLU()
-        If bwork.CancellationPending Then Exit Sub
+        Do Until bwork.CancellationPending
 
-        Dim res = xP.UserCommandFP600_PortOpened("107;N")
+            Dim res = xP.UserCommandFP600_PortOpened("107;N")
 
-        If res.Item(1).sResponse.StartsWith("P") Then
-            If IsDjubre(res.Item(1).sResponse) Then
+            If res.Item(1).sResponse.StartsWith("P") Then
+                If IsDjubre(res.Item(1).sResponse) Then
 
-                aPlus.Clear()
-                ' label1.Tag holds the location count reported for the model, so the search covers
-                ' 1 to that count.
-                For i As Integer = 1 To label1.Tag
-                    aPlus.Add(i)
-                Next
-                iMin = 0
-                imax = label1.Tag
-                SplitPLUs(label1.Tag / 2)
+                    aPlus.Clear()
+                    ' label1.Tag holds the location count reported for the model, so the search covers
+                    ' 1 to that count.
+                    For i As Integer = 1 To label1.Tag
+                        aPlus.Add(i)
+                    Next
+                    iMin = 0
+                    imax = label1.Tag
+                    SplitPLUs(label1.Tag / 2)
+                    Exit Sub
+                Else
+                    Select Case oPrinter
+                        Case "DP"
+                            ' DP puts the entry number in field 0 behind a "P" prefix. The other
+                            ' models put it in field 1.
+                            Label2.Invoke(Sub()
+                                              Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
+                                              label2.Refresh()
+                                          End Sub)
+                            DeletePLU(res.Item(1).sResponse.Split(","c)(0).Replace("P", ""))
+                        Case Else
+                            Label2.Invoke(Sub()
+                                              Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
+                                              label2.Refresh()
+                                          End Sub)
+                            DeletePLU(res.Item(1).sResponse.Split(","c)(1))
+                    End Select
+
+                End If
             Else
-                Select Case oPrinter
-                    Case "DP"
-                        ' DP puts the entry number in field 0 behind a "P" prefix. The other
-                        ' models put it in field 1.
-                        Label2.Invoke(Sub()
-                                          Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
-                                          label2.Refresh()
-                                      End Sub)
-                        DeletePLU(res.Item(1).sResponse.Split(","c)(0).Replace("P", ""))
-                    Case Else
-                        Label2.Invoke(Sub()
-                                          Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
-                                          label2.Refresh()
-                                      End Sub)
-                        DeletePLU(res.Item(1).sResponse.Split(","c)(1))
-                End Select
+                bwork.CancelAsync()
+                Try
 
-                NextPLU()
+                Catch ex As Exception
+
+                End Try
             End If
-        Else
-            bwork.CancelAsync()
-            Try
-
-            Catch ex As Exception
-
-            End Try
-        End If
+        Loop
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click

@@ -81,6 +81,9 @@ Public Class Form1Tests
     <Fact>
     Public Sub DeleteArticlesDeletesGoodAndCorruptedRecords()
         WithForm(Sub(form) Assert.Equal("Obrisano artikala: 6; artikala 0", DeleteAll(form)), Shipped("fp600.txt"))
+        ' Ten thousand records, deleted one after another by the worker thread.
+        Dim records = Enumerable.Range(1, 10000).Select(Function(i) i & ":P," & i & ",A,1.00,1,Artikal")
+        WithForm(Sub(form) Assert.Equal("Obrisano artikala: 10000; artikala 0", DeleteAll(form)), Articles({"81000"}.Concat(records).ToArray()))
     End Sub
 
     ' Each hunt searches the locations of the model: the DP one started in Work, the FP550 one in

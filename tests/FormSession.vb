@@ -91,9 +91,9 @@ Public Module FormSession
         If failure IsNot Nothing Then failure.Throw()
     End Sub
 
-    ''' <summary>Handles the window's messages until done() holds, or fails after 20 seconds.</summary>
+    ''' <summary>Handles the window's messages until done() holds, or fails after 60 seconds.</summary>
     Public Sub PumpUntil(ByVal done As Func(Of Boolean))
-        Dim deadline = Now.AddSeconds(20)
+        Dim deadline = Now.AddSeconds(60)
         While Not done()
             Assert.True(Now < deadline, "timed out")
             Application.DoEvents()
