@@ -248,11 +248,12 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' An entry counts as corrupted when field 5 starts with XXXXX. The response needs at least six
-    ''' comma fields, or the index throws.
+    ''' An entry counts as corrupted when field 5 starts with XXXXX, and on DP also when its number
+    ''' exceeds the location count, as in Work. The response needs at least six comma fields, or the
+    ''' index throws.
     ''' </summary>
     Function IsDjubre(ByVal sVal As String)
-        Return sVal.Split(","c)(5).Trim.StartsWith("XXXXX")
+        Return sVal.Split(","c)(5).Trim.StartsWith("XXXXX") Or (oPrinter = "DP" AndAlso sVal.Split(","c)(0).Replace("P", "") > label1.Tag)
     End Function
 
     ''' <summary>
