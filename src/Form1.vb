@@ -234,7 +234,7 @@ Public Class Form1
                 SplitPLUs(iP)
             ElseIf IsDjubre(res.Item(1).sResponse) Then
                 iMin = iPlu
-                Dim iP = CInt(iPlu + (imax - iPlu) / 2)
+                Dim iP = CInt(iPlu + Math.Ceiling((imax - iPlu) / 2))
                 aPlus.RemoveRange(0, aPlus.IndexOf(iPlu))
                 SplitPLUs(iP)
             Else
@@ -330,7 +330,7 @@ Public Class Form1
         End If
         If iPLU <= TextBox1.Text Then
             iMin = iPLU
-            Dim iPlus As Integer = CInt(iPLU + Math.Floor((imax - iPLU) / 2))
+            Dim iPlus As Integer = CInt(iPLU + Math.Ceiling((imax - iPLU) / 2))
             aPlus.RemoveRange(0, aPlus.IndexOf(iPLU))
             divertPLU(iPlus)
         Else

@@ -36,11 +36,13 @@ Public Class Form1Tests
                  End Sub)
     End Sub
 
-    <Fact>
-    Public Sub TheHalvingCheckFindsTheNumberTyped()
+    <Theory>
+    <InlineData("100")>
+    <InlineData("81000")>
+    Public Sub TheHalvingCheckFindsTheNumberTyped(ByVal number As String)
         WithForm(Sub(form)
-                     form.TextBox1.Text = "100"
-                     Assert.Equal({"100"}, Click(form.Button3))
+                     form.TextBox1.Text = number
+                     Assert.Equal({number}, Click(form.Button3))
                  End Sub)
     End Sub
 
@@ -87,11 +89,12 @@ Public Class Form1Tests
     End Sub
 
     ' Each hunt searches the locations of the model: the DP one started in Work, the FP550 one in
-    ' NextPLU after a good record. On DP a number beyond the locations marks the record corrupted in
-    ' the hunt too.
+    ' NextPLU after a good record, up to the last location. On DP a number beyond the locations
+    ' marks the record corrupted in the hunt too.
     <Theory>
     <InlineData("10000", "9000:P99999,X,XXXXX,0,0,XXXXXXXXXX", "Obrisano artikala: 1; artikala 0")>
     <InlineData("65023", "3:P,3,A,120.00,10,Mleko|60000:P,99999,X,XXXXX,0,XXXXXXXXXX", "Obrisano artikala: 2; artikala 0")>
+    <InlineData("65023", "65023:P,99999,X,XXXXX,0,XXXXXXXXXX", "Obrisano artikala: 1; artikala 0")>
     <InlineData("10000", "50:P12345,A,1.00,1,0,Artikal|60:P60,A,1.00,1,0,Mleko", "Obrisano artikala: 2; artikala 0")>
     Public Sub EachHuntSearchesTheLocationsOfTheModel(ByVal locations As String, ByVal records As String, ByVal result As String)
         WithForm(Sub(form) Assert.Equal(result, DeleteAll(form)), Articles({locations}.Concat(records.Split("|"c)).ToArray()))
