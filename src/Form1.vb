@@ -312,6 +312,7 @@ Public Class Form1
         imax = 81000
         iMin = 1
 
+        aPlus.Clear()
         For i = 1 To 81000
             aPlus.Add(i)
         Next
