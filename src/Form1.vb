@@ -184,7 +184,7 @@ Public Class Form1
 
             Dim res = xP.UserCommandFP600("107;I")
 
-            If res.Item(1).sResponse.Split(","c).Length = 3 Then
+            If res.Item(1).sResponse IsNot Nothing AndAlso res.Item(1).sResponse.Split(","c).Length = 3 Then
                 ' The progress bar spans the article count, one step per deleted entry.
                 pbar.Maximum = CInt(res.Item(1).sResponse.Split(","c)(2))
             Else
@@ -432,7 +432,7 @@ Public Class Form1
         Dim srl As SortedList(Of Integer, HillFiscal1.FPCommands) = xP.UserCommandFP600("107;I")
 
 
-        If srl.Item(1).sResponse.Split(","c).Length = 3 Then
+        If srl.Item(1).sResponse IsNot Nothing AndAlso srl.Item(1).sResponse.Split(","c).Length = 3 Then
             Button2.Enabled = True
             Dim loc = srl.Item(1).sResponse.Split(","c)(1)
             If loc = "81000" Then
@@ -448,6 +448,7 @@ Public Class Form1
             MsgBox("Uredjaj se ne javlja. Proverite kabl i uredjaj.", MsgBoxStyle.Critical, Nothing)
             label1.Text = ""
             Me.Close()
+            Exit Sub
         End If
 
         MessageBox.Show("Obrisano artikala: " & iObrisano)

@@ -88,6 +88,21 @@ Public Class Form1Tests
         WithForm(Sub(form) Assert.Equal("Obrisano artikala: 10000; artikala 0", DeleteAll(form)), Articles({"81000"}.Concat(records).ToArray()))
     End Sub
 
+    <Fact>
+    Public Sub APrinterFallingSilentEndsTheRunWithTheCountAndCloses()
+        Dim line = StartLine(Articles({"81000"}.Concat(Enumerable.Range(1, 2000).Select(Function(i) i & ":P," & i & ",A,1.00,1,Artikal")).ToArray()), "/dev/ttyUSB8")
+        WithForm(Sub(form)
+                     form.ComboBox1.Text = "/dev/ttyUSB8"
+                     Click(form.Button1)
+                     Using unplug As New Threading.Timer(Sub(state) StopLine(line), Nothing, 300, -1)
+                         Dim shown = Click(form.Button2, NoAnswer)
+                         Assert.StartsWith("Obrisano artikala: ", shown(0))
+                         Assert.Equal({NoAnswer}, shown.Skip(1))
+                     End Using
+                     Assert.True(form.IsDisposed)
+                 End Sub)
+    End Sub
+
     ' Each hunt searches the locations of the model: the DP one started in Work, the FP550 one in
     ' NextPLU after a good record, up to the last location. On DP a number beyond the locations
     ' marks the record corrupted in the hunt too.
