@@ -84,13 +84,12 @@ Public Class Form1Tests
     Public Sub DeleteArticlesDeletesGoodAndCorruptedRecords()
         WithForm(Sub(form) Assert.Equal("Obrisano artikala: 6; artikala 0", DeleteAll(form)), Shipped("fp600.txt"))
         ' Ten thousand records, deleted one after another by the worker thread.
-        Dim records = Enumerable.Range(1, 10000).Select(Function(i) i & ":P," & i & ",A,1.00,1,Artikal")
-        WithForm(Sub(form) Assert.Equal("Obrisano artikala: 10000; artikala 0", DeleteAll(form)), Articles({"81000"}.Concat(records).ToArray()))
+        WithForm(Sub(form) Assert.Equal("Obrisano artikala: 10000; artikala 0", DeleteAll(form)), GoodArticles(10000))
     End Sub
 
     <Fact>
     Public Sub APrinterFallingSilentEndsTheRunWithTheCountAndCloses()
-        Dim line = StartLine(Articles({"81000"}.Concat(Enumerable.Range(1, 2000).Select(Function(i) i & ":P," & i & ",A,1.00,1,Artikal")).ToArray()), "/dev/ttyUSB8")
+        Dim line = StartLine(GoodArticles(2000), "/dev/ttyUSB8")
         WithForm(Sub(form)
                      form.ComboBox1.Text = "/dev/ttyUSB8"
                      Click(form.Button1)
@@ -127,7 +126,6 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub CancelStopsTheRunWithTheCountDeletedSoFar()
-        Dim records = Enumerable.Range(1, 800).Select(Function(i) i & ":P," & i & ",A,1.00,1,Artikal")
         WithForm(Sub(form)
                      Click(form.Button1)
                      Click(form.Button2)
@@ -137,7 +135,7 @@ Public Class Form1Tests
                      Click(form.Button1)
                      Assert.InRange(deleted, 1, 799)
                      Assert.Equal("artikala " & (800 - deleted), form.label1.Text.Split(","c).Last.Trim)
-                 End Sub, Articles({"81000"}.Concat(records).ToArray()))
+                 End Sub, GoodArticles(800))
     End Sub
 
 End Class

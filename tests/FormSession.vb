@@ -22,6 +22,11 @@ Public Module FormSession
         Return file
     End Function
 
+    ''' <summary>Writes an FP600 articles file with good records at locations 1 to count.</summary>
+    Public Function GoodArticles(ByVal count As Integer) As String
+        Return Articles({"81000"}.Concat(Enumerable.Range(1, count).Select(Function(i) i & ":P," & i & ",A,1.00,1,Artikal")).ToArray())
+    End Function
+
     Public Function StartLine(ByVal articlesFile As String, ByVal port As String) As Process
         Dim line = Process.Start(New ProcessStartInfo("sh", String.Join(" ", IO.Path.Combine(stubs, "serial-line.sh"), articlesFile, port)) With {.UseShellExecute = False})
         Dim deadline = Now.AddSeconds(10)
