@@ -18,11 +18,11 @@ Public Class Form1
 
         If srl.Item(1).sResponse Is Nothing Then
             MsgBox("Uredjaj se ne javlja. Proverite kabl i uredjaj.", MsgBoxStyle.Critical, Nothing)
-            label1.Text = ""
+            Label1.Text = ""
             Exit Sub
         ElseIf srl.Item(1).sResponse.ToString = "" Then
             MsgBox("Uredjaj se ne javlja. Proverite kabl i uredjaj.", MsgBoxStyle.Critical, Nothing)
-            label1.Text = ""
+            Label1.Text = ""
             Exit Sub
         ElseIf srl.Item(1).sResponse.Split(","c).Length = 3 Then
             MsgBox("Uredjaj je povezan.", MsgBoxStyle.Information, Nothing)
@@ -30,7 +30,7 @@ Public Class Form1
             Dim more As String = ""
             If srl.Item(1).sResponse.Split(","c)(0) = 1 Then more = vbCrLf + "Postoji nezatvoren isečak."
             MsgBox("Uredjaj se ne javlja. Proverite kabl i uredjaj." + more, MsgBoxStyle.Critical, Nothing)
-            label1.Text = ""
+            Label1.Text = ""
             Exit Sub
         End If
 
@@ -42,19 +42,19 @@ Public Class Form1
             Button2.Enabled = CInt(srl.Item(1).sResponse.Split(","c)(2)) > 0
 
             Dim loc = srl.Item(1).sResponse.Split(","c)(1)
-            ' Field 1, the location count, picks the model. It is stored in label1.Tag as the
+            ' Field 1, the location count, picks the model. It is stored in Label1.Tag as the
             ' search upper bound, and oPrinter picks the reply format.
             If loc = "81000" Then
-                label1.Text = "uredjaj:FP600, lokacija 81.000, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
-                label1.Tag = 81000
+                Label1.Text = "uredjaj:FP600, lokacija 81.000, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
+                Label1.Tag = 81000
                 oPrinter = "FP600"
             ElseIf loc = "65023" Then
-                label1.Text = "uredjaj:FP550, lokacija 65.023, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
-                label1.Tag = 65023
+                Label1.Text = "uredjaj:FP550, lokacija 65.023, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
+                Label1.Tag = 65023
                 oPrinter = "FP550"
             ElseIf loc = "10000" Then
-                label1.Text = "uredjaj:DP, lokacija 10.000, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
-                label1.Tag = 10000
+                Label1.Text = "uredjaj:DP, lokacija 10.000, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
+                Label1.Tag = 10000
                 oPrinter = "DP"
             End If
         End If
@@ -122,9 +122,9 @@ Public Class Form1
 
         cmbBR.Text = 19200
 
-        label1.Text = ""
+        Label1.Text = ""
 
-        ' The worker thread reads the combo boxes and label1, and writes Label2 through Invoke. This
+        ' The worker thread reads the combo boxes and Label1, and writes Label2 through Invoke. This
         ' turns off the cross-thread check that would otherwise throw on those reads.
         Control.CheckForIllegalCrossThreadCalls = False
 
@@ -189,7 +189,7 @@ Public Class Form1
                 pbar.Maximum = CInt(res.Item(1).sResponse.Split(","c)(2))
             Else
                 MsgBox("Uredjaj se ne javlja. Proverite kabl i uredjaj.", MsgBoxStyle.Critical, Nothing)
-                label1.Text = ""
+                Label1.Text = ""
                 Exit Sub
             End If
 
@@ -220,7 +220,7 @@ Public Class Form1
 
             Label2.Invoke(Sub()
                               Label2.Text = "bad location - searching " + CStr(iPlu) + " range " + CStr(iMin) + "-" + CStr(imax)
-                              label2.Refresh()
+                              Label2.Refresh()
                           End Sub)
             Dim res = xP.UserCommandFP600_PortOpened("107;F" + CStr(iPlu))
 
@@ -253,7 +253,7 @@ Public Class Form1
     ''' index throws.
     ''' </summary>
     Function IsDjubre(ByVal sVal As String)
-        Return sVal.Split(","c)(5).Trim.StartsWith("XXXXX") Or (oPrinter = "DP" AndAlso sVal.Split(","c)(0).Replace("P", "") > label1.Tag)
+        Return sVal.Split(","c)(5).Trim.StartsWith("XXXXX") Or (oPrinter = "DP" AndAlso sVal.Split(","c)(0).Replace("P", "") > Label1.Tag)
     End Function
 
     ''' <summary>
@@ -269,14 +269,14 @@ Public Class Form1
                 If IsDjubre(res.Item(1).sResponse) Then
 
                     aPlus.Clear()
-                    ' label1.Tag holds the location count reported for the model, so the search covers
+                    ' Label1.Tag holds the location count reported for the model, so the search covers
                     ' 1 to that count.
-                    For i As Integer = 1 To label1.Tag
+                    For i As Integer = 1 To Label1.Tag
                         aPlus.Add(i)
                     Next
                     iMin = 0
-                    imax = label1.Tag
-                    SplitPLUs(label1.Tag / 2)
+                    imax = Label1.Tag
+                    SplitPLUs(Label1.Tag / 2)
                     Exit Sub
                 Else
                     Select Case oPrinter
@@ -285,13 +285,13 @@ Public Class Form1
                             ' models put it in field 1.
                             Label2.Invoke(Sub()
                                               Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
-                                              label2.Refresh()
+                                              Label2.Refresh()
                                           End Sub)
                             DeletePLU(res.Item(1).sResponse.Split(","c)(0).Replace("P", ""))
                         Case Else
                             Label2.Invoke(Sub()
                                               Label2.Text = "brišem " + res.Item(1).sResponse.Split(","c)(5).Trim
-                                              label2.Refresh()
+                                              Label2.Refresh()
                                           End Sub)
                             DeletePLU(res.Item(1).sResponse.Split(","c)(1))
                     End Select
@@ -380,12 +380,12 @@ Public Class Form1
                     If res.Item(1).sResponse.Split(","c)(0).Replace("P", "") > Label1.Tag Then
                         xP = New HillFiscal1.HillFiscal1(eFiscalRegisterType.eFP600, "", ComboBox1.Text, cmbBR.Text)
                         aPlus.Clear()
-                        For i As Integer = 1 To label1.Tag
+                        For i As Integer = 1 To Label1.Tag
                             aPlus.Add(i)
                         Next
                         iMin = 0
-                        imax = label1.Tag
-                        SplitPLUs(label1.Tag / 2)
+                        imax = Label1.Tag
+                        SplitPLUs(Label1.Tag / 2)
                     Else
                         xP = New HillFiscal1.HillFiscal1(eFiscalRegisterType.eFP600, "", ComboBox1.Text, cmbBR.Text)
                         DeletePLU(res.Item(1).sResponse.Split(","c)(0).Replace("P", ""))
@@ -396,13 +396,13 @@ Public Class Form1
                     If IsDjubre(res.Item(1).sResponse) Then
                         xP = New HillFiscal1.HillFiscal1(eFiscalRegisterType.eFP600, "", ComboBox1.Text, cmbBR.Text)
                         aPlus.Clear()
-                        For i As Integer = 1 To label1.Tag
+                        For i As Integer = 1 To Label1.Tag
                             aPlus.Add(i)
                         Next
                         ' Search bounds are reset here for each new corruption hunt.
                         iMin = 0
-                        imax = label1.Tag
-                        SplitPLUs(label1.Tag / 2)
+                        imax = Label1.Tag
+                        SplitPLUs(Label1.Tag / 2)
                     Else
                         xP = New HillFiscal1.HillFiscal1(eFiscalRegisterType.eFP600, "", ComboBox1.Text, cmbBR.Text)
                         DeletePLU(res.Item(1).sResponse.Split(","c)(1))
@@ -436,17 +436,17 @@ Public Class Form1
             Button2.Enabled = True
             Dim loc = srl.Item(1).sResponse.Split(","c)(1)
             If loc = "81000" Then
-                label1.Text = "uredjaj:FP600, lokacija 81.000, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
+                Label1.Text = "uredjaj:FP600, lokacija 81.000, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
             ElseIf loc = "65023" Then
-                label1.Text = "uredjaj:FP550, lokacija 65.023, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
+                Label1.Text = "uredjaj:FP550, lokacija 65.023, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
             ElseIf loc = "10000" Then
-                label1.Text = "uredjaj:DP, lokacija 10.000, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
+                Label1.Text = "uredjaj:DP, lokacija 10.000, artikala " + CStr(CInt(srl.Item(1).sResponse.Split(","c)(2)))
             End If
-            label1.Tag = srl.Item(1).sResponse.Split(","c)(1)
+            Label1.Tag = srl.Item(1).sResponse.Split(","c)(1)
         Else
             MessageBox.Show("Obrisano artikala: " & iObrisano)
             MsgBox("Uredjaj se ne javlja. Proverite kabl i uredjaj.", MsgBoxStyle.Critical, Nothing)
-            label1.Text = ""
+            Label1.Text = ""
             Me.Close()
             Exit Sub
         End If

@@ -53,7 +53,7 @@ Public Class Form1Tests
     Public Sub ConnectNamesTheModelAndItsArticles(ByVal file As String, ByVal model As String)
         WithForm(Sub(form)
                      Assert.Equal({"Uredjaj je povezan."}, Click(form.Button1))
-                     Assert.Equal(model, form.label1.Text)
+                     Assert.Equal(model, form.Label1.Text)
                      Assert.True(form.Button2.Enabled)
                  End Sub, Shipped(file))
     End Sub
@@ -62,7 +62,7 @@ Public Class Form1Tests
     Public Sub ConnectTellsOfAnOpenReceipt()
         WithForm(Sub(form)
                      Assert.Equal({NoAnswer + vbCrLf + "Postoji nezatvoren isečak."}, Click(form.Button1))
-                     Assert.Equal("", form.label1.Text)
+                     Assert.Equal("", form.Label1.Text)
                      Assert.False(form.Button2.Enabled)
                  End Sub, Articles("81000,open", "1:P,1,A,120.00,10,Mleko"))
     End Sub
@@ -77,7 +77,7 @@ Public Class Form1Tests
         Assert.Equal({"Uredjaj je povezan."}, Click(form.Button1))
         Dim shown = Click(form.Button2, "Obrisano")
         Click(form.Button1)
-        Return shown.Last + "; " + form.label1.Text.Split(","c).Last.Trim
+        Return shown.Last + "; " + form.Label1.Text.Split(","c).Last.Trim
     End Function
 
     <Fact>
@@ -134,7 +134,7 @@ Public Class Form1Tests
                      Dim deleted = CInt(Click(form.Button2, "Obrisano").Last.Split(" "c).Last)
                      Click(form.Button1)
                      Assert.InRange(deleted, 1, 799)
-                     Assert.Equal("artikala " & (800 - deleted), form.label1.Text.Split(","c).Last.Trim)
+                     Assert.Equal("artikala " & (800 - deleted), form.Label1.Text.Split(","c).Last.Trim)
                  End Sub, GoodArticles(800))
     End Sub
 
