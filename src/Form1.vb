@@ -299,11 +299,6 @@ Public Class Form1
                 End If
             Else
                 bwork.CancelAsync()
-                Try
-
-                Catch ex As Exception
-
-                End Try
             End If
         Loop
     End Sub
