@@ -20,7 +20,7 @@ Public Class Form1
             MsgBox("Uredjaj se ne javlja. Proverite kabl i uredjaj.", MsgBoxStyle.Critical, Nothing)
             Label1.Text = ""
             Exit Sub
-        ElseIf srl.Item(1).sResponse.ToString = "" Then
+        ElseIf srl.Item(1).sResponse = "" Then
             MsgBox("Uredjaj se ne javlja. Proverite kabl i uredjaj.", MsgBoxStyle.Critical, Nothing)
             Label1.Text = ""
             Exit Sub
@@ -331,7 +331,7 @@ Public Class Form1
             divertPLU(iPlus)
         Else
             imax = iPLU
-            Dim iPlus As Integer = CInt((iMin + (Math.Floor((iPLU - iMin) / 2))))
+            Dim iPlus As Integer = CInt(iMin + Math.Floor((iPLU - iMin) / 2))
             aPlus.RemoveRange(aPlus.IndexOf(iPLU), aPlus.Count - aPlus.IndexOf(iPLU))
             divertPLU(iPlus)
         End If
